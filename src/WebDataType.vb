@@ -1,0 +1,7 @@
+''' <summary>
+''' Marker attribute. RegisterWebType adds every type carrying it to WebApiRegistry.WebDataTypes.
+''' </summary>
+Public Class WebDataType
+    Inherits Attribute
+
+End Class
