@@ -88,7 +88,7 @@ Public Class TSExport
         Try
 
             pTSBuilder.AppendLine(vbTab & vbTab & "/**")
-            If Not apiMethod.Attribute.securityType = WebFunction.SecurityType.NONE Then
+            If Not apiMethod.Attribute.securityType = WebFunction.WebSecurityType.PUBLIC Then
                 pTSBuilder.AppendLine(vbTab & vbTab & " * - Login notwendig")
             End If
             If apiMethod.SecurityFunction IsNot Nothing Then
@@ -179,7 +179,7 @@ Public Class TSExport
         If String.IsNullOrWhiteSpace(funcName) Then funcName = apiMethod.Method.Name
 
         pTSBuilder.AppendLine(vbTab & vbTab & "/**")
-        If Not apiMethod.Attribute.securityType = WebFunction.SecurityType.NONE Then
+        If Not apiMethod.Attribute.securityType = WebFunction.WebSecurityType.PUBLIC Then
             pTSBuilder.AppendLine(vbTab & vbTab & " * - Login notwendig")
         End If
         If apiMethod.SecurityFunction IsNot Nothing Then

@@ -181,7 +181,7 @@ Public Class TypeSystem
         Dim tFunctions = WebApiRegistry.FunctionRoutes 'Function/ApiMethod
         Dim tParamTypes As New Dictionary(Of Type, Integer) 'Typ/Anzahl
 
-        For Each bereich In tFunctions
+        For Each bereich As KeyValuePair(Of String, Dictionary(Of String, ApiMethod)) In tFunctions
             For Each func In bereich.Value
                 Dim apiMethod = func.Value
                 For Each param In apiMethod.MethodParameters

@@ -1,0 +1,5 @@
+<WebDataType>
+Public Enum Mood
+    Happy
+    Grumpy
+End Enum

@@ -1,0 +1,5 @@
+<WebDataType>
+Public Enum ShopKind
+    Small
+    Large
+End Enum
