@@ -17,7 +17,7 @@ Public Class ExampleFunctions
     ''' Has the signature of WebFunction.SecurityFunction: a user only reaches the own group.
     ''' </summary>
     Public Shared Function OwnGroupOnly(user As IUser, security As ISecurityProvider, functionParameters As Dictionary(Of String, Object)) As Boolean
-        Return functionParameters.ContainsKey("group") AndAlso CStr(functionParameters("group")) = CStr(user.Group)
+        Return CInt(functionParameters("group")) = user.Group
     End Function
 
     <WebFunction("demo", securityType:=WebFunction.WebSecurityType.PUBLIC, exportType:=WebFunction.JSExportType.URL)>
