@@ -21,16 +21,13 @@ Public Class ListTypeHandler
 
     ''' <summary>
     ''' A GET carries its values in the query string: there the list is joined with the separator
-    ''' of its ListSeperator attribute, or else sent as JSON. A POST sends it unchanged.
+    ''' of its ListSeperator attribute. Otherwise it goes as a complex value does.
     ''' </summary>
     Public Shared Function GetRequestPreProcessing(apiParam As ApiMethodParameter, method As WebFunction.RequestTypes) As String
-        Dim paramName = apiParam.ParamInfo.Name
-        If method <> WebFunction.RequestTypes.GET Then Return paramName
-
         Dim tSeperator As WebFunction.ListSeperator = Attribute.GetCustomAttribute(apiParam.ParamInfo, GetType(WebFunction.ListSeperator))
-        If tSeperator IsNot Nothing Then Return paramName & ".join('" & tSeperator.getSeperator() & "')"
+        If method = WebFunction.RequestTypes.GET AndAlso tSeperator IsNot Nothing Then Return apiParam.ParamInfo.Name & ".join('" & tSeperator.getSeperator() & "')"
 
-        Return "JSON.stringify(" & paramName & ")"
+        Return ComplexTypeHandler.GetRequestPreProcessing(apiParam, method)
     End Function
 
     ''' <summary>

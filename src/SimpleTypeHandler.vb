@@ -11,7 +11,7 @@ Public Class SimpleTypeHandler
     End Function
 
     ''' <summary>
-    ''' Nothing for a type that is not simple. An enum gives the name of its underlying integer.
+    ''' Nothing for a type that is not simple. An enum gives "number", as its underlying integer.
     ''' </summary>
     Public Shared Function GetTypeScriptDefinition(tType As Type) As String
         If tType Is GetType(Guid) Then Return "string"
