@@ -101,9 +101,11 @@ Public Class TSExport
 
             Dim requestFuncName = apiMethod.Attribute.functionName
             If String.IsNullOrWhiteSpace(requestFuncName) Then requestFuncName = apiMethod.Method.Name
+            Dim serverFuncName = requestFuncName
             ' On a name clash only the later method gets the request type as a suffix, e.g. a
             ' second "Save" becomes "Save_" plus the requestType name. The first one keeps the
-            ' plain name.
+            ' plain name. The suffix names only the client function; the request still sends the
+            ' server's name.
             If functionNameCache.Contains(requestFuncName) Then requestFuncName = requestFuncName & "_" & apiMethod.Attribute.requestType.ToString()
             functionNameCache.Add(requestFuncName)
 
@@ -163,7 +165,7 @@ Public Class TSExport
 
             ' returnsBlob is lowered so TypeScript gets the literals true/false instead of
             ' "True"/"False".
-            pTSBuilder.AppendLine(vbTab & vbTab & vbTab & "return torterioDoRequest_async(obj, '" & bereich & "', '" & requestFuncName & "', '" & apiMethod.Attribute.requestType.ToString() & "', " & requestObjString & ", " & apiMethod.Attribute.returnsBlob.ToString().ToLower() & ") as Promise<" & returnType & ">")
+            pTSBuilder.AppendLine(vbTab & vbTab & vbTab & "return torterioDoRequest_async(obj, '" & bereich & "', '" & serverFuncName & "', '" & apiMethod.Attribute.requestType.ToString() & "', " & requestObjString & ", " & apiMethod.Attribute.returnsBlob.ToString().ToLower() & ") as Promise<" & returnType & ">")
 
             pTSBuilder.AppendLine(vbTab & vbTab & "},")
 

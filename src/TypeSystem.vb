@@ -93,7 +93,13 @@ Public Class TypeSystem
             ' expanded inline at every use.
             If isRegisteredWebType Then WebDataTypesRecursionCache.Add(tType.Name)
 
-            tTypeDef = ComplexTypeHandler.GetTypeScriptDefinition(tType, depth)
+            Try
+                tTypeDef = ComplexTypeHandler.GetTypeScriptDefinition(tType, depth)
+            Catch
+                ' A failed expansion leaves no name behind that a later generation would take as defined.
+                If isRegisteredWebType Then WebDataTypesRecursionCache.Remove(tType.Name)
+                Throw
+            End Try
 
             If isRegisteredWebType Then
                 WebDataTypesRecursionCache.Remove(tType.Name)

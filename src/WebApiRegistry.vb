@@ -46,7 +46,8 @@ Public Class WebApiRegistry
     ''' <param name="rootType"></param>
     Public Shared Sub RegisterWebFunctions(rootType As Type)
 
-        ' GetMethods returns public instance and shared methods, including inherited ones.
+        ' GetMethods returns public instance and shared methods; of a base class only the instance
+        ' ones, so a base's Shared web function is registered with the base alone.
         For Each mMember As Reflection.MethodInfo In rootType.GetMethods()
             Dim mAttr As WebFunction = Attribute.GetCustomAttribute(mMember, GetType(WebFunction))
 

@@ -8,6 +8,11 @@ Public Class ShopFunctions
         Return a + b.GetValueOrDefault()
     End Function
 
+    <WebFunction("Shop", functionName:="Add", requestType:=WebFunction.RequestTypes.POST, securityType:=WebFunction.WebSecurityType.PUBLIC)>
+    Public Shared Function AddAll(values As List(Of Integer)) As Integer
+        Return values.Sum()
+    End Function
+
     <WebFunction("Shop")>
     Public Shared Function Find(user As IUser, <WebFunction.ListSeperator(",")> ids As Integer(), tags As List(Of String), kind As ShopKind?, parent As ShopNode) As ShopNode
         Return parent

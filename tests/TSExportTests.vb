@@ -8,6 +8,7 @@ Public Class TSExportTests
         Dim expected = {
             "shop: {" & vbLf & vbTab & vbTab & "/**" & vbLf & vbTab & vbTab & " */" & vbLf & vbTab & vbTab & "Add: (obj:any,a:number,b:number|null): Promise<number> => {",
             "return torterioDoRequest_async(obj, 'shop', 'Add', 'GET', {a:a,b:b}, false) as Promise<number>",
+            "Add_POST: (obj:any,values:number[]): Promise<number> => {" & vbLf & vbTab & vbTab & vbTab & "return torterioDoRequest_async(obj, 'shop', 'Add', 'POST', {values:values}, false) as Promise<number>",
             " * - Login notwendig" & vbLf & vbTab & vbTab & " */" & vbLf & vbTab & vbTab & "Find: (obj:any,ids:number[],tags:string[],kind:ShopKind|null,parent:ShopNode): Promise<ShopNode> => {",
             "'GET', {ids:ids.join(','),tags:JSON.stringify(tags),kind:kind,parent:JSON.stringify(parent)}, false) as Promise<ShopNode>",
             " * - Security Funktion: TORTERIO.BLL.WebApiBase.Tests.ShopFunctions.CanSave",
