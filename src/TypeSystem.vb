@@ -95,14 +95,12 @@ Public Class TypeSystem
 
             Try
                 tTypeDef = ComplexTypeHandler.GetTypeScriptDefinition(tType, depth)
-            Catch
-                ' A failed expansion leaves no name behind that a later generation would take as defined.
+            Finally
+                ' Also after a failed expansion, so a later generation does not take the name as defined.
                 If isRegisteredWebType Then WebDataTypesRecursionCache.Remove(tType.Name)
-                Throw
             End Try
 
             If isRegisteredWebType Then
-                WebDataTypesRecursionCache.Remove(tType.Name)
                 ' The full definition is stored once, and the caller receives only the type name.
                 WebDataTypesTSDefinitions.Add(tType, New WebDataTypeTSDef With {.IsEnum = False, .ClassName = tType.Name, .TypescriptDefinition = tTypeDef})
                 tTypeDef = tType.Name
