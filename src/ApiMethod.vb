@@ -51,9 +51,7 @@ Public Class ApiMethod
     Public Function Invoke(ByVal params() As Object) As Object
         ' The target is Nothing, so the method must be Shared. params must cover the full
         ' parameter list, default parameters included.
-        Dim result = Method.Invoke(Nothing, params)
-
-        Return result
+        Return Method.Invoke(Nothing, params)
     End Function
 
     Public Function InvokeSecureFunction(ByVal params() As Object) As Boolean

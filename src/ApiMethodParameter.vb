@@ -70,7 +70,6 @@ Public Class ApiMethodParameter
             m_ParameterType = ParameterType.ComplexType
         End If
 
-        Dim tAttributes = paramInfo.GetCustomAttributes(GetType(SecurableID), True)
         m_SecurityParameters = New HashSet(Of Type)()
         Dim tAttr = paramInfo.GetCustomAttributes(GetType(SecurableID), True)
         If tAttr IsNot Nothing AndAlso tAttr.Length > 0 Then

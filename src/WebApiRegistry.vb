@@ -78,15 +78,13 @@ Public Class WebApiRegistry
     Public Shared Function GetWebFunction(webbereich As String, webfunction As String, requestType As WebFunction.RequestTypes) As ApiMethod
         If FunctionRoutes.ContainsKey(webbereich.ToLower()) Then
             Dim mFuncDict = FunctionRoutes(webbereich.ToLower())
-            Dim mAMethod As ApiMethod = Nothing
             ' Enum.GetName yields the same "GET" or "POST" text as ToString at registration, so
             ' the keys match.
             Dim webFunctionParameterTyp = System.[Enum].GetName(GetType(WebFunction.RequestTypes), requestType)
 
             Dim webFuncIdentification = webfunction.ToLower() + "_" + webFunctionParameterTyp
             If mFuncDict.ContainsKey(webFuncIdentification) Then
-                mAMethod = mFuncDict(webFuncIdentification)
-                Return mAMethod
+                Return mFuncDict(webFuncIdentification)
             End If
 
         End If
