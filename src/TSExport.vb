@@ -209,16 +209,16 @@ Public Class TSExport
         Dim tSBuilder As New System.Text.StringBuilder()
 
         'kopiere Dictionary aus Registry und sortiere
-        Dim tSortedFunctions As New SortedDictionary(Of String, Tuple(Of String, Boolean))
+        Dim tSortedTypes As New SortedDictionary(Of String, Tuple(Of String, Boolean))
         tSBuilder.AppendLine("/* Typescript Interfaces und Enums */")
 
         For Each complexType In TypeSystem.WebDataTypesTSDefinitions
             ' ClassName is the short type name. Two collected types sharing it make Add throw an
             ' ArgumentException.
-            tSortedFunctions.Add(complexType.Value.ClassName, New Tuple(Of String, Boolean)(complexType.Value.TypescriptDefinition, complexType.Value.IsEnum))
+            tSortedTypes.Add(complexType.Value.ClassName, New Tuple(Of String, Boolean)(complexType.Value.TypescriptDefinition, complexType.Value.IsEnum))
         Next
 
-        For Each complexType In tSortedFunctions
+        For Each complexType In tSortedTypes
             ' Produces e.g. "interface Foo {...}" or "enum Bar {A=0,B=1}".
             tSBuilder.AppendLine((If(complexType.Value.Item2, "enum", "interface")) & " " & complexType.Key & " " & BeautifyTypeDefinition(complexType.Value.Item1))
         Next

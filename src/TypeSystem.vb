@@ -45,12 +45,12 @@ Public Class TypeSystem
     Public Shared Function GetTypeScriptDefinition(tType As Type, hasDefaultValue As Boolean, Optional depth As Integer = 0) As String
         Dim tTypeDef As String
         'Nullable prüfen und auspacken
-        Dim TTypeNullableChecktype As Type = System.Nullable.GetUnderlyingType(tType)
+        Dim underlyingType As Type = System.Nullable.GetUnderlyingType(tType)
         ' A default value makes only the top-level parameter nullable, not members found at deeper
         ' depth.
-        Dim isNullable As Boolean = (TTypeNullableChecktype IsNot Nothing) OrElse (depth = 0 AndAlso hasDefaultValue)
-        Dim isEnumNullable As Boolean = False
-        If TTypeNullableChecktype IsNot Nothing Then tType = TTypeNullableChecktype
+        Dim isNullable As Boolean = (underlyingType IsNot Nothing) OrElse (depth = 0 AndAlso hasDefaultValue)
+        Dim isRegisteredEnum As Boolean = False
+        If underlyingType IsNot Nothing Then tType = underlyingType
 
         If tType.IsEnum Then
             ' Registered enums become TypeScript enums referenced by name. Unregistered ones fall
@@ -58,7 +58,7 @@ Public Class TypeSystem
             If WebApiRegistry.WebDataTypes.Contains(tType) Then
                 If Not WebDataTypesTSDefinitions.ContainsKey(tType) Then WebDataTypesTSDefinitions.Add(tType, New WebDataTypeTSDef With {.IsEnum = True, .ClassName = tType.Name, .TypescriptDefinition = CStr(GetEnumInTypescript(tType))})
                 ' This flag makes the definition below use the enum's name.
-                isEnumNullable = True
+                isRegisteredEnum = True
             Else
                 'Wenn Enum nicht in WebDataTypes registriert, speichere als (u)integer
                 tType = tType.GetEnumUnderlyingType()
@@ -66,7 +66,7 @@ Public Class TypeSystem
 
         End If
 
-        If isEnumNullable Then
+        If isRegisteredEnum Then
             tTypeDef = tType.Name
         ElseIf tType Is GetType(System.Net.Http.StreamContent) Then
             tTypeDef = "Blob"
@@ -116,8 +116,8 @@ Public Class TypeSystem
         Dim tType As Type = apiParam.ParamInfo.ParameterType
 
         'Nullable prüfen und auspacken
-        Dim TTypeNullableChecktype As Type = System.Nullable.GetUnderlyingType(tType)
-        If TTypeNullableChecktype IsNot Nothing Then tType = TTypeNullableChecktype
+        Dim underlyingType As Type = System.Nullable.GetUnderlyingType(tType)
+        If underlyingType IsNot Nothing Then tType = underlyingType
         ' Enums are always sent as their underlying integer, registered or not.
         If tType.IsEnum Then tType = tType.GetEnumUnderlyingType()
 
