@@ -45,7 +45,7 @@ Public Class RKVViewWebUser
 
     Public Function IsAnonymous() As Boolean
         ' Anonymous only on an exact match of the whole user name.
-        Return Me.User = "%\$AnonymousWeb"
+        Return Me.User = WebApiConst.UsernameAnonymous
     End Function
 
     Public Property Benutzerhandbuch As String Implements IUser.Benutzerhandbuch

@@ -56,7 +56,7 @@ Public Class TypeSystem
             ' Registered enums become TypeScript enums referenced by name. Unregistered ones fall
             ' back to their underlying integer type.
             If WebApiRegistry.WebDataTypes.Contains(tType) Then
-                If Not WebDataTypesTSDefinitions.ContainsKey(tType) Then WebDataTypesTSDefinitions.Add(tType, New WebDataTypeTSDef With {.IsEnum = True, .ClassName = tType.Name, .TypescriptDefinition = CStr(GetEnumInTypescript(tType))})
+                If Not WebDataTypesTSDefinitions.ContainsKey(tType) Then WebDataTypesTSDefinitions.Add(tType, New WebDataTypeTSDef With {.IsEnum = True, .ClassName = tType.Name, .TypescriptDefinition = GetEnumInTypescript(tType)})
                 ' This flag makes the definition below use the enum's name.
                 isRegisteredEnum = True
             Else
@@ -160,7 +160,7 @@ Public Class TypeSystem
     ''' Builds a body of Name=value pairs with values from SimpleTypeHandler.Serialize. An enum
     ''' without members yields "{}".
     ''' </summary>
-    Private Shared Function GetEnumInTypescript(type As Type)
+    Private Shared Function GetEnumInTypescript(type As Type) As String
         Dim tEnumClassDef = "{"
 
         Dim enumValues = [Enum].GetValues(type)
